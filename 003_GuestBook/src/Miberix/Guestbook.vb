@@ -551,7 +551,7 @@ Namespace Miberix
 
         ' Read data from database only for the first time,then from session
 
-        If Not Page.IsPostBack Or Page.Session(Me.UniqueID & "_DateSet") Is Nothing Then
+        If Not Page.IsPostBack Or Page.Session(Me.UniqueID & "_DataSet") Is Nothing Then
             da = ConnectToAccessDB("select * from Posts")
             da.Fill(AllMessages, "Posts")
             AllMessages.Tables("Posts").DefaultView.Sort = "LastReplyTime desc"

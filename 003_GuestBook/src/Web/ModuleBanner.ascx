@@ -1,0 +1,2 @@
+<%@ Control Language="C#" Inherits="GuestBook.Web.BannerModule" %>
+<p>公告：<%= notice %></p>

@@ -1,0 +1,2 @@
+<%@ Control Language="C#" Inherits="GuestBook.Web.modules.FooterModule" %>
+<p><%= executetime() %></p>
