@@ -102,7 +102,11 @@ Public Class GuestbookTests
         Dim page As String = Site.Open(browser)
         Dim topic As String = Site.Topics(page)(1)
         Dim id As String = Site.Sql("select ID from Posts where MessageTopic = '" & topic & "'")
+        ' a postback works on the data set kept in the session, not on a new read of the database
+        Site.Sql("insert into Posts (Name, Email, MessageTopic, Message, MessageTime, LastReplyTime) values ('Dan', '', 'Unread', 'x', datetime('now', 'localtime'), datetime('now', 'localtime'))")
         Dim opened As String = Site.Post(browser, page, "__EVENTTARGET", "Guestbook1_ShowReply", "__EVENTARGUMENT", "1")
+        Assert.Equal(Site.Topics(page), Site.Topics(opened))
+        Assert.DoesNotContain("Unread", opened)
         Assert.Contains("class='ReplyName'", opened)
         Assert.DoesNotContain("class='ReplyName'", Site.Post(browser, opened, "__EVENTTARGET", "Guestbook1_Cancel", "__EVENTARGUMENT", "0"))
         Dim sent As String = Site.Post(browser, opened, "__EVENTTARGET", "Guestbook1_SendReply", "__EVENTARGUMENT", id,
