@@ -50,5 +50,5 @@ CONF
 trap 'kill $(jobs -p) 2>/dev/null' EXIT INT TERM
 MONO_CFG_DIR="$SITE_DIR/cfg" MONO_IOMAP=all fastcgi-mono-server4 --applications=/:"$root",/Web:"$web" --socket=tcp:127.0.0.1:$((PORT + 1)) > "$SITE_DIR/mono.log" 2>&1 &
 nginx -c "$SITE_DIR/nginx.conf" -g 'daemon off;' &
-echo "serving http://127.0.0.1:$PORT/ and http://127.0.0.1:$PORT/Web/"
+echo "serving http://127.0.0.1:$PORT/ and http://127.0.0.1:$PORT/Web/view.aspx"
 wait

@@ -56,9 +56,9 @@ namespace GuestBook.Tests
 		{
 			int today = int.Parse(Counted("今日留言"));
 			Sites.Browser guest = new Sites.Browser();
-			Sites.Page view = sites.Follow(guest, Write(guest, "路人甲", "jia@example.com", "12345", "大家好 [b]你好[/b]"), "/Web/");
+			Sites.Page view = sites.Follow(guest, Write(guest, "路人甲", "jia@example.com", "12345", "大家好 [b]你好[/b] <i>斜体</i>"), "/Web/");
 			Assert.Equal("路人甲", Sites.All(view.Html, Authors)[0]);
-			Assert.Contains("<b>你好</b>", view.Html);
+			Assert.Contains("<b>你好</b> &lt;i&gt;斜体&lt;/i&gt;", view.Html);
 			Assert.Equal((today + 1).ToString(), Counted("今日留言"));
 			Assert.Equal(Count().ToString(), Counted("留言总数"));
 		}
@@ -102,16 +102,19 @@ namespace GuestBook.Tests
 
 			Sites.Page reply = sites.Get(manager, "/Web/reply.aspx?id=" + toReply + "&page=1");
 			Assert.Contains("请回复", reply.Html);
-			Assert.EndsWith("view.aspx?page=1", sites.Post(manager, "/Web/reply.aspx?id=" + toReply + "&page=1", reply, "TB", "已经回复", "Button1", "回复").Location);
-			Assert.Equal("已经回复", sites.Sql(Db, "select 回复 from 留言 where ID = " + toReply));
+			Assert.EndsWith("view.aspx?page=1", sites.Post(manager, "/Web/reply.aspx?id=" + toReply + "&page=1", reply, "TB", "已经回复[emot]em03.gif[/emot]", "Button1", "回复").Location);
+			Assert.Contains("站长回复：已经回复<img src=\"images/emot/em03.gif\"", sites.Get(manager, "/Web/view.aspx").Html);
 
 			sites.Get(manager, "/Web/view.aspx?del=" + toDelete);
 			Assert.Equal("0", sites.Sql(Db, "select count(*) from 留言 where ID = " + toDelete));
 
 			Sites.Page setup = sites.Get(manager, "/Web/setup.aspx");
-			sites.Post(manager, "/Web/setup.aspx", setup, "s1", "站长的留言本", "Button1", "保存");
+			sites.Post(manager, "/Web/setup.aspx", setup, "s1", "站长的留言本", "s12", "YES", "Button1", "保存");
+			Write(new Sites.Browser(), "路人丙", "bing@example.com", "", "允许 <i>HTML</i>");
+			Assert.Contains("允许 <i>HTML</i>", sites.Get(new Sites.Browser(), "/Web/view.aspx").Html);
 			Assert.Contains("站长的留言本", sites.Get(new Sites.Browser(), "/Web/view.aspx").Html);
-			Assert.Equal("5", sites.Sql(Db, "select 每页留言数 from 设置"));
+			Assert.Equal("5|1", sites.Sql(Db, "select 每页留言数, 允许HTML from 设置"));
+			sites.Post(manager, "/Web/setup.aspx", sites.Get(manager, "/Web/setup.aspx"), "s12", "NO", "Button1", "保存");
 
 			Assert.EndsWith("view.aspx", sites.Get(manager, "/Web/login.aspx").Location);
 			Assert.DoesNotContain("系统设置", sites.Get(manager, "/Web/view.aspx").Html);

@@ -90,9 +90,10 @@ Public Class GuestbookTests
     Public Sub ANewPostIsSavedAndListedFirst()
         Dim browser As New HttpClient()
         Dim page As String = Site.Post(browser, Site.Open(browser), "__EVENTTARGET", "Guestbook1_SubmitPost",
-            "Guestbook1_NewName", "Ann", "Guestbook1_NewEmail", "ann@example.com", "Guestbook1_NewMessageTopic", "Hello", "Guestbook1_NewMessage", "A new post")
+            "Guestbook1_NewName", "Ann", "Guestbook1_NewEmail", "ann@example.com", "Guestbook1_NewMessageTopic", "Hello", "Guestbook1_NewMessage", "A <b>new</b> post")
         Assert.Equal("Hello", Site.Topics(page)(0))
-        Assert.Equal("Ann|ann@example.com|A new post", Site.Sql("select Name, Email, Message from Posts where MessageTopic = 'Hello'"))
+        Assert.Contains(">A &lt;b&gt;new&lt;/b&gt; post<", page)
+        Assert.Equal("Ann|ann@example.com|A &lt;b&gt;new&lt;/b&gt; post", Site.Sql("select Name, Email, Message from Posts where MessageTopic = 'Hello'"))
         Assert.Equal("Hello", Site.Topics(Site.Open(New HttpClient()))(0))
     End Sub
 

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" %>
+<%@ Page Language="C#" ValidateRequest="false" %>
 <%@ Register TagPrefix="Miberix" Namespace="Miberix" Assembly="App" %>
 <html><head><meta charset="utf-8"><title>Guestbook</title></head>
 <body>

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="GuestBook.Web.Input" %>
+<%@ Page Language="C#" Inherits="GuestBook.Web.Input" ValidateRequest="false" %>
 <%@ Register TagPrefix="gb" TagName="Write" Src="ModuleWrite.ascx" %>
 <%@ Register TagPrefix="gb" TagName="SysConfig" Src="ModuleSysConfig.ascx" %>
 <%@ Register TagPrefix="gb" TagName="Banner" Src="ModuleBanner.ascx" %>
