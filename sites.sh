@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts both sites: http://127.0.0.1:$PORT/ (the root pages and the control's example, Miberix/Default.aspx)
-# and http://127.0.0.1:$PORT/Web/ (the main site), with nginx-light and mono-fastcgi-server4. It builds
+# and http://127.0.0.1:$PORT/Web/view.aspx (the main site), with nginx-light and mono-fastcgi-server4. It builds
 # when nothing is built, lays out a fresh copy in $SITE_DIR (git ignores it), makes each database from
 # its .sql file, and serves until it is stopped (Ctrl-C or SIGTERM). PORT: 8080; SITE_DIR: .site.
 set -eu

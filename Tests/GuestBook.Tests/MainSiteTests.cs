@@ -111,8 +111,9 @@ namespace GuestBook.Tests
 			Sites.Page setup = sites.Get(manager, "/Web/setup.aspx");
 			sites.Post(manager, "/Web/setup.aspx", setup, "s1", "站长的留言本", "s12", "YES", "Button1", "保存");
 			Write(new Sites.Browser(), "路人丙", "bing@example.com", "", "允许 <i>HTML</i>");
-			Assert.Contains("允许 <i>HTML</i>", sites.Get(new Sites.Browser(), "/Web/view.aspx").Html);
-			Assert.Contains("站长的留言本", sites.Get(new Sites.Browser(), "/Web/view.aspx").Html);
+			string guestView = sites.Get(new Sites.Browser(), "/Web/view.aspx").Html;
+			Assert.Contains("允许 <i>HTML</i>", guestView);
+			Assert.Contains("站长的留言本", guestView);
 			Assert.Equal("5|1", sites.Sql(Db, "select 每页留言数, 允许HTML from 设置"));
 			sites.Post(manager, "/Web/setup.aspx", sites.Get(manager, "/Web/setup.aspx"), "s12", "NO", "Button1", "保存");
 
