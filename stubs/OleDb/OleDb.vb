@@ -16,7 +16,9 @@ Namespace System.Data.OleDb
 
         Public Sub New(ByVal connectionString As String)
             Dim file As String = Regex.Match(connectionString, "Data Source=([^;]*)", RegexOptions.IgnoreCase).Groups(1).Value
-            Inner = New SqliteConnection("Data Source=" & file & ";FailIfMissing=True")
+            ' WAL, so that a reader a page leaves open (a redirect before its Close) does not hold up
+            ' another connection's write, as with Jet.
+            Inner = New SqliteConnection("Data Source=" & file & ";FailIfMissing=True;Journal Mode=Wal")
         End Sub
 
         Public Sub Open()
