@@ -74,17 +74,19 @@ namespace GuestBook.DataAccess
         private OleDbDataAdapter dsCommand = null;
 		/// <summary>
 		/// Each command is created on first use with its own connection, then kept on the object
-		/// and reused.
+		/// and reused; the load command is made anew when the id it reads (loadId) changes.
 		/// </summary>
 		private OleDbCommand loadCommand = null;
+		private int loadId;
        	private OleDbCommand insertCommand = null;
 		private OleDbCommand updateCommand = null;
 		private string ConnectionString;
         
 		private OleDbCommand GetLoadCommand(int id)
 		{			
-			if (loadCommand == null)
+			if (loadCommand == null || id != loadId)
 			{
+				loadId = id;
 				String selectSQL;
 				selectSQL = "Select " + 
 					"ID,IP,QQ,标题,回复,内容,时间,头像,信箱,性别,主页,作者 "+
@@ -221,17 +223,23 @@ namespace GuestBook.DataAccess
 			OleDbCommand myCommand = new OleDbCommand(countSQL,conn);
 			
 			conn.Open();
+			int count=0;
+			try
+			{
 			// count(ID) returns a single row, so the loop runs once; the value is converted
 			// through its text form.
 			OleDbDataReader myReader = myCommand.ExecuteReader();
-			int count=0;
 			while (myReader.Read())                
 			{					
 				count=int.Parse(myReader.GetValue(0).ToString());					
 			}			
 			myReader.Close();					
 			myCommand.Dispose();
+			}
+			finally
+			{
 			conn.Close();	
+			}
 			return count;
 			
 		}
@@ -243,6 +251,8 @@ namespace GuestBook.DataAccess
 			OleDbConnection conn = new OleDbConnection(ConnectionString);			
 			OleDbCommand myCommand = new OleDbCommand(deleteSQL,conn);			
 			conn.Open();
+			try
+			{
 			// ExecuteNonQuery returns the number of rows removed: 1 when the ID existed, 0 when it
 			// did not, which gives false.
 			if(myCommand.ExecuteNonQuery ()>0)
@@ -257,6 +267,11 @@ namespace GuestBook.DataAccess
 				conn.Close();
 				return false;
 			}		
+			}
+			finally
+			{
+			conn.Close();
+			}
 		}	
 	}
 }

@@ -252,9 +252,15 @@ namespace GuestBook.DataAccess
 			// The command is run directly rather than through an adapter, so the connection has to
 			// be opened here.
 			mycommand.Connection.Open();
+			try
+			{
 			// Updates every row of 设置; if the table has no rows, nothing changes.
 			mycommand.ExecuteNonQuery();
+			}
+			finally
+			{
 			mycommand.Connection.Close();			
+			}
 			mycommand.Dispose();
 			// conn is the same object as mycommand.Connection and is already closed; calling Close
 			// on a closed connection does nothing.

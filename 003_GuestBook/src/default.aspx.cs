@@ -107,10 +107,10 @@ namespace GuestBook
             			
 			reader.Read();
 
-			if(reader.IsDBNull(0) || reader["Reply"] == null || reader["Reply"] == string.Empty || reader["Reply"] == "")		//意味着没有回复
-				Response.Redirect("Reply.aspx?GuestID=" + e.CommandArgument);
+			if(reader.IsDBNull(0) || reader["Reply"] == null || (string)reader["Reply"] == string.Empty || (string)reader["Reply"] == "")		//意味着没有回复
+				Response.Redirect("Reply.aspx?GuestID=" + e.CommandArgument, false);
 			else
-				Response.Redirect("showmsg.aspx?msg=该留言已经回复过了，请不要重复回复。");
+				Response.Redirect("showmsg.aspx?msg=该留言已经回复过了，请不要重复回复。", false);
 
 			reader.Close();
 
@@ -158,6 +158,8 @@ namespace GuestBook
 		{
 
 			if(Url == null || Url == string.Empty || Url == "")
+				return ("作者主页");
+			if(!Url.StartsWith("http://") && !Url.StartsWith("https://"))		//只链接网页地址
 				return ("作者主页");
 
 			return("<a href=\"" + HttpUtility.HtmlEncode(Url) + "\" target=_blank>作者主页</a>");

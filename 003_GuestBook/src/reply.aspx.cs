@@ -61,13 +61,19 @@ namespace GuestBook
 			string SqlCommand = "update guestbook set Reply = ? where ID = ?";
 			
 			conn.Open();
+			try
+			{
 			cmd = new OleDbCommand(SqlCommand, conn);
 			cmd.Parameters.Add(new OleDbParameter("@Reply", ReplyText));
 			OleDbParameter idParam = new OleDbParameter("@ID", OleDbType.Integer);
 			idParam.Value = Convert.ToInt32(GuestID);
 			cmd.Parameters.Add(idParam);
 			cmd.ExecuteNonQuery();
+			}
+			finally
+			{
 			conn.Close();
+			}
 
 			Response.Redirect("showmsg.aspx?msg=留言回复成功。");
 		}

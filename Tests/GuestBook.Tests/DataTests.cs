@@ -34,6 +34,12 @@ namespace GuestBook.Tests
 			Assert.Equal("乙", page[0]["作者"]);
 			Assert.True(((DateTime)page[0]["时间"]) > DateTime.Now.AddMinutes(-5));
 			Assert.Equal("甲", new GuestBookSystem().GetGuestBook(1, 5, -1)[0]["作者"]);
+			// one GuestBooks reads one message, then the list
+			using (GuestBooks guestbooks = new GuestBooks())
+			{
+				Assert.Equal("甲", guestbooks.GetGuestBookData(0, 5, (int)page[0]["ID"] - 1).Tables["留言"].Rows[0]["作者"]);
+				Assert.Equal(2, guestbooks.GetGuestBookData(0, 5, -1).Tables["留言"].Rows.Count);
+			}
 		}
 
 		[Fact]

@@ -102,10 +102,16 @@ namespace GuestBook.Tests
 
 			Sites.Page reply = sites.Get(manager, "/Web/reply.aspx?id=" + toReply + "&page=1");
 			Assert.Contains("请回复", reply.Html);
+			// the reply form sent back by a guest writes nothing
+			sites.Post(new Sites.Browser(), "/Web/reply.aspx?id=" + toReply + "&page=1", reply, "TB", "路人的回复", "Button1", "回复");
+			Assert.Equal("", sites.Sql(Db, "select 回复 from 留言 where ID = " + toReply));
 			Assert.EndsWith("view.aspx?page=1", sites.Post(manager, "/Web/reply.aspx?id=" + toReply + "&page=1", reply, "TB", "已经回复[emot]em03.gif[/emot]", "Button1", "回复").Location);
 			Assert.Contains("站长回复：已经回复<img src=\"images/emot/em03.gif\"", sites.Get(manager, "/Web/view.aspx").Html);
 
+			// only the view's own delete link, which carries the session's key, deletes
 			sites.Get(manager, "/Web/view.aspx?del=" + toDelete);
+			Assert.Equal("1", sites.Sql(Db, "select count(*) from 留言 where ID = " + toDelete));
+			sites.Get(manager, "/Web/" + Regex.Match(view.Html, "view.aspx\\?del=" + toDelete + "&key=\\w+").Value);
 			Assert.Equal("0", sites.Sql(Db, "select count(*) from 留言 where ID = " + toDelete));
 
 			Sites.Page setup = sites.Get(manager, "/Web/setup.aspx");

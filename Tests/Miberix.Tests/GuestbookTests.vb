@@ -120,6 +120,11 @@ Public Class GuestbookTests
 
     <Fact>
     Public Sub TheAdminDeletesAReplyAndAPostThenLogsOut()
+        ' a guest's delete of a reply deletes nothing
+        Dim guest As New HttpClient()
+        Site.Post(guest, Site.Open(guest), "__EVENTTARGET", "Guestbook1_DeleteReply", "__EVENTARGUMENT", Site.Sql("select ID from Replies where Message = 'Reply to the first post'"))
+        Assert.Equal("1", Site.Sql("select count(*) from Replies where Message = 'Reply to the first post'"))
+
         Dim browser As New HttpClient()
         Assert.Contains("Wrong Password!!", AdminLogin(browser, "wrong"))
         Dim page As String = AdminLogin(browser, "miberix")

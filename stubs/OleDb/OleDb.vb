@@ -96,9 +96,10 @@ Namespace System.Data.OleDb
             Me.Connection = connection
         End Sub
 
-        ' The same command for SQLite: @name placeholders become ?, which SQLite binds by position.
+        ' The same command for SQLite: Jet's @@IDENTITY, the last ID this connection inserted, is
+        ' last_insert_rowid(); @name placeholders become ?, which SQLite binds by position.
         Friend Function ToSqlite() As SqliteCommand
-            Dim command As New SqliteCommand(Regex.Replace(CommandText, "@\w+", "?"), Connection.Inner)
+            Dim command As New SqliteCommand(Regex.Replace(CommandText.Replace("@@IDENTITY", "last_insert_rowid()"), "@\w+", "?"), Connection.Inner)
             For Each p As OleDbParameter In Parameters.Items
                 Dim sp As New SqliteParameter()
                 sp.SourceColumn = p.SourceColumn

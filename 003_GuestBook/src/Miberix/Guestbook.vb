@@ -97,7 +97,7 @@ Namespace Miberix
 
         Private Sub AdminLogin(ByVal sender As Object, ByVal e As EventArgs) Handles LinkLogin.Click
 
-            If TextBoxPwd.Text = ParentObject.AdminPassword Then
+            If ParentObject.AdminPassword <> "" And TextBoxPwd.Text = ParentObject.AdminPassword Then
                 ParentObject.AllowAdmin = True
                 ParentObject.Page.Session.Add(ParentObject.ClientID & "_admin", True)
                 ParentObject.DataBind()
@@ -162,7 +162,7 @@ Namespace Miberix
             SendReplyHTML.Text = theTEMPReply
         End Sub
         Private Sub BindBetween(ByVal sender As Object, ByVal e As EventArgs) Handles BetweenHTML.DataBinding
-            If (ParentObject.CurrentRowIndex = ParentObject.PageSize - 1 Or ParentObject.CurrentRowIndex = ParentObject.AllMessages.Tables("Posts").Rows.Count - 1) Then _
+            If (ParentObject.CurrentRowIndex = ParentObject.PageSize - 1 Or ParentObject.CurrentRowIndex = ParentObject.AllMessages.Tables("Posts").Rows.Count - 1 - ParentObject.CurrentPageIndex * ParentObject.PageSize) Then _
                 BetweenHTML.Text = "" _
             Else _
                 BetweenHTML.Text = ParentObject.EachTemplate(4)
@@ -188,7 +188,7 @@ Namespace Miberix
                     theTemplate = Replace(theTemplate, "[Email]", "<a href='mailto:" & theEmail & "'>" & theEmail & "</a>")
                 Case EnumEmailDisplayType.Image
                     theTemplate = Replace(theTemplate, "[Name]", theName)
-                    If theEmail <> "" Then theTemplate = Replace(theTemplate, "[Email]", "<a href='mailto:" & theEmail & "'><img border=0 src='" & thePath & "'></a>")
+                    If theEmail <> "" Then theTemplate = Replace(theTemplate, "[Email]", "<a href='mailto:" & theEmail & "'><img border=0 src='" & thePath & "'></a>") Else theTemplate = Replace(theTemplate, "[Email]", "")
                 Case EnumEmailDisplayType.WithName
                     If theEmail = "" Then
                         theTemplate = Replace(theTemplate, "[Name]", theName)
@@ -238,7 +238,7 @@ Namespace Miberix
 
         Public Shared Function CreateTextBoxHTML(ByVal TextBoxName As String, ByVal theClientID As String, ByVal theWidth As Integer) As String
             Dim theObjectName As Object = theClientID & "_" & TextBoxName
-            Return "<Input class='" & TextBoxName & "' Name='" & theObjectName & "'>"
+            Return "<Input class='" & TextBoxName & "' Name='" & theObjectName & "' style='width:" & theWidth & "px'>"
         End Function
 
         Public Shared Function CreateTextBoxHTML(ByVal TextBoxName As String, ByVal theClientID As String, ByVal theCols As Integer, ByVal theRows As Integer)
@@ -441,7 +441,8 @@ Namespace Miberix
 
     Protected Overrides Sub Render(ByVal output As System.Web.UI.HtmlTextWriter)
 
-        If Me.Style("POSITION") = "absolute" Then
+        Dim IsAbsolute As Boolean = Me.Style("POSITION") = "absolute"
+        If IsAbsolute Then
             output.AddStyleAttribute("Top", Me.Style("TOP"))
             output.AddStyleAttribute("Left", Me.Style("LEFT"))
             output.AddStyleAttribute("POSITION", "Absolute")
@@ -466,7 +467,7 @@ Namespace Miberix
         output.Write(theForm)
         output.Write("</div>")
 
-        If Me.Style("POSITION") = "absolute" Then output.RenderEndTag()
+        If IsAbsolute Then output.RenderEndTag()
 
     End Sub
 #End Region
@@ -592,7 +593,7 @@ Namespace Miberix
         Else If theEvent = Me.ClientID & "_ShowReply" Then RaiseEvent OnShowReply(CInt(Page.Request("__EVENTARGUMENT"))) _
         Else If theEvent = Me.ClientID & "_SendReply" Then RaiseEvent OnSendReply(CInt(Page.Request("__EVENTARGUMENT"))) _
         Else If theEvent = Me.ClientID & "_Cancel" Then RaiseEvent OnCancelReply() _
-        Else If theEvent = Me.ClientID & "_DeleteReply" Then RaiseEvent OnDeleteReply(CInt(Page.Request("__EVENTARGUMENT")))
+        Else If theEvent = Me.ClientID & "_DeleteReply" And AllowAdmin = True Then RaiseEvent OnDeleteReply(CInt(Page.Request("__EVENTARGUMENT")))
     End Sub
 
     Private Sub ConfigureDataGrid()
@@ -653,9 +654,9 @@ Namespace Miberix
         AllMessages.Tables("Replies").Rows.Add(theRow)
         da = ConnectToAccessDB("select * from Replies")
         Dim upCode As New OleDbCommandBuilder(da)
-        da.Update(AllMessages, "Replies")
         conn.Open()
-        Dim SelectNewID As New OleDbCommand("Select ID from Replies order by ID desc", conn)
+        da.Update(AllMessages, "Replies")
+        Dim SelectNewID As New OleDbCommand("Select @@IDENTITY", conn)
         Dim theID As Integer = CType(SelectNewID.ExecuteScalar, Integer)
         AllMessages.Tables("Replies").Rows(AllMessages.Tables("Replies").Rows.Count - 1).Item("ID") = theID
         AllMessages.Tables("Replies").AcceptChanges()
@@ -666,6 +667,7 @@ Namespace Miberix
         SelectNewID.Parameters.Add("LastReplyTime", OleDbType.Date).Value = theRow("MessageTime")
         SelectNewID.Parameters.Add("ID", OleDbType.Integer).Value = PostID
         SelectNewID.ExecuteNonQuery()
+        conn.Close()
         EditItemIndex = -1
 
     End Sub
@@ -684,13 +686,14 @@ Namespace Miberix
 
         da = ConnectToAccessDB("select * from Posts order by MessageTime desc")
         Dim upCode As New OleDbCommandBuilder(da)
-        da.Update(AllMessages, "Posts")
         conn.Open()
-        Dim SelectNewID As New OleDbCommand("Select ID from Posts order by ID desc", conn)
+        da.Update(AllMessages, "Posts")
+        Dim SelectNewID As New OleDbCommand("Select @@IDENTITY", conn)
 
         Dim theID As Integer = CType(SelectNewID.ExecuteScalar, Integer)
         AllMessages.Tables("Posts").Rows(AllMessages.Tables("Posts").Rows.Count - 1).Item("ID") = theID
         AllMessages.Tables("Posts").AcceptChanges()
+        conn.Close()
 
     End Sub
 
@@ -753,7 +756,7 @@ Namespace Miberix
         Dim Path As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Page.Request.MapPath(DBSource)
         conn = New OleDbConnection(Path)
         Dim theda As New OleDbDataAdapter(SQL, conn)
-        theda.ContinueUpdateOnError = True
+        theda.ContinueUpdateOnError = False
         Return theda
     End Function
 

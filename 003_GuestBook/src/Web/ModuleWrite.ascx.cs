@@ -57,11 +57,11 @@ namespace GuestBook.Web
 				
 				int s=(int)ro.Next(0,names.Length);  //随机读取表情
 				if (s>names.Length-8)
-					s-=8;
+					s=Math.Max(0,s-8);
 
 				if (emots==null)
 					emots=new string[8];
-				for(i=0;i<8;i++)
+				for(i=0;i<8 && i+s<names.Length;i++)
 					emots[i]=names[i+s];
 			}
 		}
@@ -199,6 +199,8 @@ namespace GuestBook.Web
 					tbxTitle,"",tbxText,faceName,tbxEmail,tbxSex,tbxHomePage,tbxName);
 
 				#region 写留言计数数据
+				lock (Global.CountLock)
+				{
 				DataSet ds =new DataSet ();
 				ds.ReadXml(Global.CountPath);
 				DateTime d;
@@ -212,6 +214,7 @@ namespace GuestBook.Web
 				ds.AcceptChanges();
 				ds.WriteXml(Global.CountPath);
 				ds.Dispose();
+				}
 				#endregion
 
 				#region 设置防刷新Cookies

@@ -14,8 +14,9 @@ namespace GuestBook.Web
 	public class Global : System.Web.HttpApplication
 	{
         #region 属性
-		public static DateTime dStart;
+		[ThreadStatic] public static DateTime dStart;			//每个请求线程各自的开始时间
 		public static string CountPath;						//Xml文件的绝对路径
+		public static readonly object CountLock=new object();	//同一时刻只有一个请求读写计数文件
 
 		//系统配置行存入应用程序状态变量中
 		static public DataRowView SysConfigRow;				//系统配置信息

@@ -39,17 +39,16 @@ namespace GuestBook.Web
             if (Request.QueryString["id"]!=null)
                 if (CommonFun.IsNumeric (Request.QueryString["id"].ToString()) )
 					id=int.Parse(Request.QueryString["id"].ToString());
+			//用户合法性验证，回发时也要验证
+			if (Session["name"]==null)
+			{ 
+				Session["name"]="";
+				Response.Redirect("view.aspx");
+			}
+            if(Session["name"].ToString()!=SysConfigRow["站长"].ToString())
+				Response.Redirect("view.aspx");
 			if (!Page.IsPostBack)								
 			{
-				//用户合法性验证
-				if (Session["name"]==null)
-				{ 
-					Session["name"]="";
-					Response.Redirect("view.aspx");
-				}
-                if(Session["name"].ToString()!=SysConfigRow["站长"].ToString())
-					Response.Redirect("view.aspx");
-
 
 				//表格前景
 				color1=SysConfigRow["表格前景"].ToString();
@@ -69,11 +68,11 @@ namespace GuestBook.Web
 				
 				s=(int)ro.Next(0,names.Length);  //随机读取
 				if (s>names.Length-8)
-					s-=8;
+					s=Math.Max(0,s-8);
 
 				if (emots==null)
 					emots=new string[8];
-				for(int i=0;i<8;i++)
+				for(int i=0;i<8 && i+s<names.Length;i++)
 					emots[i]=names[i+s];
 			}
 		}
@@ -85,6 +84,7 @@ namespace GuestBook.Web
 			if(id!=-1)
 			{   
                 moduleItemView=new GuestBookSystem().GetGuestBook(0,1,id);
+				if (moduleItemView.Count==0) Response.Redirect("view.aspx");
 				this.LB.Text=CommonFun.SqBCode(moduleItemView[0].Row["内容"].ToString());
 				replytext=moduleItemView[0].Row["回复"].ToString();
 			}

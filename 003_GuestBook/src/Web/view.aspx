@@ -12,12 +12,12 @@
 <table width="100%" style="background:<%= color5 %>">
 <tr style="color:<%= color2 %>"><td><img src="face/<%# Eval("头像") %>"> <b class="author"><%# Eval("作者") %></b> (<%# Eval("性别") %>)
   <b class="title"><%# Eval("标题") %></b> <span class="time"><%# Eval("时间") %></span></td></tr>
-<tr><td>信箱：<%# Eval("信箱") %> QQ：<%# Eval("QQ") %> 主页：<a href="<%# Eval("主页") %>"><%# Eval("主页") %></a>
+<tr><td>信箱：<%# Eval("信箱") %> QQ：<%# Eval("QQ") %> 主页：<a href="<%# Eval("主页").ToString().StartsWith("http://") || Eval("主页").ToString().StartsWith("https://") ? Eval("主页") : "" %>"><%# Eval("主页") %></a>
   <% if (Manager || SysConfigRow["允许查看IP"].ToString() == "True") { %>IP：<%# Eval("IP") %><% } %></td></tr>
 <tr><td style="color:<%= color3 %>" class="content"><%# GuestBook.Common.CommonFun.SqBCode(Eval("内容").ToString()) %></td></tr>
 <tr><td style="color:<%= color4 %>" class="reply">站长回复：<%# GuestBook.Common.CommonFun.SqBCode(Eval("回复").ToString()) %></td></tr>
 <% if (Manager) { %><tr><td><a href="reply.aspx?id=<%# Eval("ID") %>&page=<%= CurrentPage %>">回复</a>
-  <a href="view.aspx?del=<%# Eval("ID") %>">删除</a></td></tr><% } %>
+  <a href="view.aspx?del=<%# Eval("ID") %>&key=<%= Session["delkey"] %>">删除</a></td></tr><% } %>
 </table>
 </ItemTemplate>
 </asp:DataList>

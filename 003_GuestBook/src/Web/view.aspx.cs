@@ -71,6 +71,8 @@ namespace GuestBook.Web
 				loadGuestBook((CurrentPage-1)*PageMaxRecord,PageMaxRecord);   //显示分页浏览记录				
 
 				//留言计数保存
+				lock (Global.CountLock)
+				{
 				DataSet ds =new DataSet ();
 				ds.ReadXml(Global.CountPath);
 				Manager=false;
@@ -78,8 +80,9 @@ namespace GuestBook.Web
                     if(Session["name"].ToString()==SysConfigRow["站长"].ToString())
 					{
 						Manager=true;	//登陆了是管理员
+						if (Session["delkey"]==null) Session["delkey"]=Guid.NewGuid().ToString("N");	//删除链接所带的本会话密钥
 
-						if(Request.QueryString["del"]!=null)
+						if(Request.QueryString["del"]!=null && Request.QueryString["key"]==Session["delkey"].ToString())
                             if(GuestBook.Common.CommonFun.IsNumeric(Request.QueryString["del"].ToString()))
 							{
 								int tid =  int.Parse(Request.QueryString["del"].ToString());
@@ -124,6 +127,7 @@ namespace GuestBook.Web
 				ds.WriteXml (Global.CountPath);
 				ds.Clear();
 				ds.Dispose();
+				}
 			}
 		}
 		#endregion
