@@ -9,14 +9,14 @@ namespace GuestBook.Common
 
 	public class CommonFun
 	{
-		//UBB 标记与对应的 HTML
+		//UBB 标记与对应的 HTML；[url] 只链接网页地址
 		private static readonly string[,] UBBTAGS = {
 			{@"\[b\](.*?)\[/b\]", "<b>$1</b>"},
 			{@"\[i\](.*?)\[/i\]", "<i>$1</i>"},
 			{@"\[u\](.*?)\[/u\]", "<u>$1</u>"},
 			{@"\[color=([#\w]+)\](.*?)\[/color\]", "<font color=\"$1\">$2</font>"},
-			{@"\[url\](.*?)\[/url\]", "<a href=\"$1\" target=\"_blank\">$1</a>"},
-			{@"\[url=([^\]""]+)\](.*?)\[/url\]", "<a href=\"$1\" target=\"_blank\">$2</a>"},
+			{@"\[url\](https?://.*?)\[/url\]", "<a href=\"$1\" target=\"_blank\">$1</a>"},
+			{@"\[url=(https?://[^\]""]+)\](.*?)\[/url\]", "<a href=\"$1\" target=\"_blank\">$2</a>"},
 			{@"\[email\](.*?)\[/email\]", "<a href=\"mailto:$1\">$1</a>"},
 			{@"\[img\]([^\[""]+)\[/img\]", "<img src=\"$1\" border=\"0\">"},
 			{@"\[emot\]([\w.-]+)\[/emot\]", "<img src=\"images/emot/$1\" border=\"0\">"},
