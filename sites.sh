@@ -7,7 +7,7 @@ set -eu
 cd "$(dirname "$0")"
 PORT=${PORT:-8080}
 SITE_DIR=${SITE_DIR:-$PWD/.site}
-src=003_GuestBook/src
+src=GuestBook
 [ -f $src/bin/Debug/net48/GuestBook.dll ] && [ -f $src/Web/bin/Debug/net48/GuestBook.Web.dll ] || dotnet build GuestBook.slnx
 rm -rf "$SITE_DIR" && mkdir -p "$SITE_DIR/tmp"
 root=$SITE_DIR/root web=$SITE_DIR/root/Web
