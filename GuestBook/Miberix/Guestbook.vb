@@ -237,13 +237,11 @@ Namespace Miberix
         End Function
 
         Public Shared Function CreateTextBoxHTML(ByVal TextBoxName As String, ByVal theClientID As String, ByVal theWidth As Integer) As String
-            Dim theObjectName As Object = theClientID & "_" & TextBoxName
-            Return "<Input class='" & TextBoxName & "' Name='" & theObjectName & "' style='width:" & theWidth & "px'>"
+            Return "<Input class='" & TextBoxName & "' Name='" & theClientID & "_" & TextBoxName & "' style='width:" & theWidth & "px'>"
         End Function
 
         Public Shared Function CreateTextBoxHTML(ByVal TextBoxName As String, ByVal theClientID As String, ByVal theCols As Integer, ByVal theRows As Integer)
-            Dim theObjectName As Object = theClientID & "_" & TextBoxName
-            Return "<Textarea class='" & TextBoxName & "' Name='" & theObjectName & "' Cols='" & theCols & "' Rows='" & theRows & "'></Textarea>"
+            Return "<Textarea class='" & TextBoxName & "' Name='" & theClientID & "_" & TextBoxName & "' Cols='" & theCols & "' Rows='" & theRows & "'></Textarea>"
         End Function
     End Class
 
@@ -541,8 +539,6 @@ Namespace Miberix
 #Region " Page's Method "
 
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
-        Dim Setsort As Boolean = True
-
         RenderTheBlock = True
         Page.RegisterStartupScript(Me.UniqueID & "_SubmitPost", GetValidPostJS())
         Page.RegisterStartupScript(Me.UniqueID & "_SendReply", GetValidReplyJS())
@@ -572,7 +568,7 @@ Namespace Miberix
         End If
         ViewSortByID = New DataView(AllMessages.Tables("Posts"))
         ViewSortByID.Sort = "ID"
-        If ShowLoginInterface = Setsort Then
+        If ShowLoginInterface = True Then
             If Page.Session(Me.ClientID & "_admin") = True Then
                 AllowAdmin = True
             Else
@@ -798,12 +794,10 @@ Namespace Miberix
     Private CurrentRowIndex As Integer
 
     Private Sub Guestbook_DataBinding(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DataBinding
-        Dim BuildTemplate As Boolean = True
-
-        If RenderTheBlock = BuildTemplate Then
+        If RenderTheBlock = True Then
             Dim TemplateFile As String = DataGridTemplate.ReadFile(Page.Request.MapPath(TemplateSource))
             EachTemplate = Split(TemplateFile, "[--Delimiter--]")
-            If AllowAdmin = BuildTemplate Then
+            If AllowAdmin = True Then
                 Columns(1).Visible = True
             Else
                 Columns(1).Visible = False
