@@ -58,7 +58,7 @@ namespace GuestBook.DataAccess
 		public const string IP_PARM   = "@IP";
 		public const string QQ_PARM    = "@QQ";
 		public const string TITLE_PARM = "@标题";
-		public const string RECALL_PARM = "@回复";
+		public const string REPLY_PARM = "@回复";
 		public const string CONTENT_PARM = "@内容";
 		public const string TIME_PARM = "@时间";
 		public const string FACE_PARM = "@头像";
@@ -121,7 +121,7 @@ namespace GuestBook.DataAccess
 				insertCommand.Parameters.Add(new OleDbParameter(IP_PARM,OleDbType.Char));
 				insertCommand.Parameters.Add(new OleDbParameter(QQ_PARM,OleDbType.Char));
 				insertCommand.Parameters.Add(new OleDbParameter(TITLE_PARM,OleDbType.Char));
-				insertCommand.Parameters.Add(new OleDbParameter(RECALL_PARM,OleDbType.Char));
+				insertCommand.Parameters.Add(new OleDbParameter(REPLY_PARM,OleDbType.Char));
 				insertCommand.Parameters.Add(new OleDbParameter(CONTENT_PARM,OleDbType.Char));
 				insertCommand.Parameters.Add(new OleDbParameter(FACE_PARM,OleDbType.Char));
 				insertCommand.Parameters.Add(new OleDbParameter(EMAIL_PARM,OleDbType.Char));
@@ -133,7 +133,7 @@ namespace GuestBook.DataAccess
 				insertCommand.Parameters[IP_PARM].SourceColumn= "IP";
 				insertCommand.Parameters[QQ_PARM].SourceColumn= "QQ";
 				insertCommand.Parameters[TITLE_PARM].SourceColumn= "标题";
-				insertCommand.Parameters[RECALL_PARM].SourceColumn= "回复";
+				insertCommand.Parameters[REPLY_PARM].SourceColumn= "回复";
 				insertCommand.Parameters[CONTENT_PARM].SourceColumn= "内容";
 				insertCommand.Parameters[FACE_PARM].SourceColumn= "头像";
 				insertCommand.Parameters[EMAIL_PARM].SourceColumn= "信箱";
@@ -151,10 +151,10 @@ namespace GuestBook.DataAccess
 				updateSQL="Update 留言 Set 回复=@回复 Where ID=@ID";
 				updateCommand = new OleDbCommand(updateSQL,new OleDbConnection(ConnectionString));
 				updateCommand.CommandType = CommandType.Text;
-				updateCommand.Parameters.Add(new OleDbParameter(RECALL_PARM,OleDbType.Char));
+				updateCommand.Parameters.Add(new OleDbParameter(REPLY_PARM,OleDbType.Char));
 				// 回复 is added before ID to match the placeholder order in the statement.
 				updateCommand.Parameters.Add(new OleDbParameter(ID_PARM,OleDbType.Integer));
-				updateCommand.Parameters[RECALL_PARM].SourceColumn= "回复";
+				updateCommand.Parameters[REPLY_PARM].SourceColumn= "回复";
 				updateCommand.Parameters[ID_PARM].SourceColumn= "ID";
 			}
 			return updateCommand;

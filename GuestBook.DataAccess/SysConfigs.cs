@@ -176,7 +176,7 @@ namespace GuestBook.DataAccess
 		/// whenever it finishes; a database failure surfaces as an exception from Open or
 		/// ExecuteNonQuery.
 		/// </summary>
-		public  bool UpdateSysConfig(SysConfigData  sysconifg)
+		public  bool UpdateSysConfig(SysConfigData  sysconfig)
 		{										
 			string updateSQL;
 			updateSQL="Update 设置 "+
@@ -229,25 +229,25 @@ namespace GuestBook.DataAccess
 			// provider converts it to the parameter's OleDbType when the command runs; for
 			// example, a 每页留言数 of 10 is sent as "10" and a true flag as "True". A DBNull cell
 			// becomes an empty string.
-			mycommand.Parameters[TITLE_PARM].Value=sysconifg.Tables["设置"].Rows[0]["标题"].ToString();
-			mycommand.Parameters[TABLEC_PARM].Value=sysconifg.Tables["设置"].Rows[0]["表格前景"].ToString();
-			mycommand.Parameters[ANNOUNCEB_PARM].Value=sysconifg.Tables["设置"].Rows[0]["发贴间隔"].ToString();
-			mycommand.Parameters[NOTIC_PARM].Value=sysconifg.Tables["设置"].Rows[0]["公告"].ToString();
-			mycommand.Parameters[REPLYC_PARM].Value=sysconifg.Tables["设置"].Rows[0]["回复内容"].ToString();
-			mycommand.Parameters[ANNOUNCEL_PARM].Value=sysconifg.Tables["设置"].Rows[0]["留言长度"].ToString();
-			mycommand.Parameters[ANNOUNCEC_PARM].Value=sysconifg.Tables["设置"].Rows[0]["留言内容"].ToString();
+			mycommand.Parameters[TITLE_PARM].Value=sysconfig.Tables["设置"].Rows[0]["标题"].ToString();
+			mycommand.Parameters[TABLEC_PARM].Value=sysconfig.Tables["设置"].Rows[0]["表格前景"].ToString();
+			mycommand.Parameters[ANNOUNCEB_PARM].Value=sysconfig.Tables["设置"].Rows[0]["发贴间隔"].ToString();
+			mycommand.Parameters[NOTIC_PARM].Value=sysconfig.Tables["设置"].Rows[0]["公告"].ToString();
+			mycommand.Parameters[REPLYC_PARM].Value=sysconfig.Tables["设置"].Rows[0]["回复内容"].ToString();
+			mycommand.Parameters[ANNOUNCEL_PARM].Value=sysconfig.Tables["设置"].Rows[0]["留言长度"].ToString();
+			mycommand.Parameters[ANNOUNCEC_PARM].Value=sysconfig.Tables["设置"].Rows[0]["留言内容"].ToString();
 			
-			mycommand.Parameters[PAGEMAXR_PARM].Value =sysconifg.Tables["设置"].Rows[0]["每页留言数"].ToString();
-			mycommand.Parameters[PASSWORD_PARM].Value=sysconifg.Tables["设置"].Rows[0]["密码"].ToString();
-			mycommand.Parameters[TABLEC_PARM].Value=sysconifg.Tables["设置"].Rows[0]["表格前景"].ToString();
-			mycommand.Parameters[NAME_PARM].Value=sysconifg.Tables["设置"].Rows[0]["名称"].ToString();
-			mycommand.Parameters[TIMEC_PARM].Value=sysconifg.Tables["设置"].Rows[0]["时间栏"].ToString();
-			mycommand.Parameters[HOMEPAGE_PARM].Value=sysconifg.Tables["设置"].Rows[0]["首页"].ToString();
-			mycommand.Parameters[TABLEC_PARM].Value=sysconifg.Tables["设置"].Rows[0]["表格前景"].ToString();
-			mycommand.Parameters[EMAIL_PARM].Value=sysconifg.Tables["设置"].Rows[0]["信箱"].ToString();
-			mycommand.Parameters[ALLOWHTML_PARM].Value=sysconifg.Tables["设置"].Rows[0]["允许HTML"].ToString();
-			mycommand.Parameters[SEEIP_PARM].Value=sysconifg.Tables["设置"].Rows[0]["允许查看IP"].ToString();
-			mycommand.Parameters[MANAGER_PARM].Value=sysconifg.Tables["设置"].Rows[0]["站长"].ToString();
+			mycommand.Parameters[PAGEMAXR_PARM].Value =sysconfig.Tables["设置"].Rows[0]["每页留言数"].ToString();
+			mycommand.Parameters[PASSWORD_PARM].Value=sysconfig.Tables["设置"].Rows[0]["密码"].ToString();
+			mycommand.Parameters[TABLEC_PARM].Value=sysconfig.Tables["设置"].Rows[0]["表格前景"].ToString();
+			mycommand.Parameters[NAME_PARM].Value=sysconfig.Tables["设置"].Rows[0]["名称"].ToString();
+			mycommand.Parameters[TIMEC_PARM].Value=sysconfig.Tables["设置"].Rows[0]["时间栏"].ToString();
+			mycommand.Parameters[HOMEPAGE_PARM].Value=sysconfig.Tables["设置"].Rows[0]["首页"].ToString();
+			mycommand.Parameters[TABLEC_PARM].Value=sysconfig.Tables["设置"].Rows[0]["表格前景"].ToString();
+			mycommand.Parameters[EMAIL_PARM].Value=sysconfig.Tables["设置"].Rows[0]["信箱"].ToString();
+			mycommand.Parameters[ALLOWHTML_PARM].Value=sysconfig.Tables["设置"].Rows[0]["允许HTML"].ToString();
+			mycommand.Parameters[SEEIP_PARM].Value=sysconfig.Tables["设置"].Rows[0]["允许查看IP"].ToString();
+			mycommand.Parameters[MANAGER_PARM].Value=sysconfig.Tables["设置"].Rows[0]["站长"].ToString();
 						
 			// The command is run directly rather than through an adapter, so the connection has to
 			// be opened here.

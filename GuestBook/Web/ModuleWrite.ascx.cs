@@ -55,7 +55,7 @@ namespace GuestBook.Web
 				for(i=0;i<names.Length;i++)
 					names[i]=names[i].Replace(Server.MapPath("images\\emot\\"),"");
 				
-				int s=(int)ro.Next(0,names.Length);  //随机读取表情
+				int s=ro.Next(0,names.Length);  //随机读取表情
 				if (s>names.Length-8)
 					s=Math.Max(0,s-8);
 
@@ -95,8 +95,7 @@ namespace GuestBook.Web
 				if (postTime !="") 
 				{
 					interval =(int)(System.DateTime.Now-System.DateTime.Parse(postTime)).TotalSeconds;
-					int temp=int.Parse(ModuleBase.SysConfigRow["发贴间隔"].ToString());
-					if (interval<temp)
+					if (interval<int.Parse(ModuleBase.SysConfigRow["发贴间隔"].ToString()))
 						Response.Redirect("info.aspx?ID=6,");
 				}
 				#endregion
@@ -166,7 +165,6 @@ namespace GuestBook.Web
 
 				#region 数据整理
 				//判断是否允许HTML
-				string _ishtml = ModuleBase.SysConfigRow["允许HTML"].ToString();
 				if (ModuleBase.SysConfigRow["允许HTML"].ToString()=="False")
 					tbxText= Server.HtmlEncode(tbxText);
 				//获得性别

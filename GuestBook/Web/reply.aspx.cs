@@ -66,7 +66,7 @@ namespace GuestBook.Web
 				for(int i=0;i<names.Length;i++)
 					names[i]=names[i].Replace(Server.MapPath("images\\emot\\"),"");
 				
-				s=(int)ro.Next(0,names.Length);  //随机读取
+				s=ro.Next(0,names.Length);  //随机读取
 				if (s>names.Length-8)
 					s=Math.Max(0,s-8);
 
