@@ -28,27 +28,28 @@ namespace GuestBook.Tests
 			start.EnvironmentVariables["PORT"] = Port.ToString();
 			start.EnvironmentVariables["SITE_DIR"] = Dir;
 			server = Process.Start(start);
-			for (int i = 0; i < 240 && !Responds(); i++)
+			for (int i = 0; i < 240 && !Responds("/default.aspx"); i++)
 				Thread.Sleep(500);
 		}
 
 		public string WebConfigBefore;
 
 		// The main site's first visit: Global writes the connection string into Web.config, on which
-		// Mono starts the application anew.
+		// Mono starts the application anew, at times cutting off that visit's answer; then it answers.
 		public void OpenMainSite()
 		{
 			lock (this)
 				if (WebConfigBefore == null)
 				{
 					WebConfigBefore = File.ReadAllText(Path.Combine(Dir, "root/Web/Web.config"));
-					Get(new Browser(), "/Web/view.aspx");
+					for (int i = 0; i < 120 && !Responds("/Web/view.aspx"); i++)
+						Thread.Sleep(500);
 				}
 		}
 
-		private bool Responds()
+		private bool Responds(string path)
 		{
-			try { return Get(new Browser(), "/default.aspx").Status == HttpStatusCode.OK; }
+			try { return Get(new Browser(), path).Status == HttpStatusCode.OK; }
 			catch (Exception) { return false; }
 		}
 
